@@ -92,13 +92,7 @@ Friend Class frmMain
 	Private Sub frmMain_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
 		'On Error Resume Next
 		Dim g As Graphics = e.Graphics
-		Try
-			g.DrawImage(txtImage, 8, 35, txtImage.Width, txtImage.Height)
-		Finally
-			If g IsNot Nothing Then
-				g.Dispose()
-			End If
-		End Try
+		g.DrawImage(txtImage, 8, 35, txtImage.Width, txtImage.Height)
         'On Error GoTo 0
 	End Sub
 
