@@ -362,8 +362,7 @@ Module modUpdate
     Public Sub CompareLocalFiles()
         Dim Found As Boolean
         Dim FilePath As String
-
-        colCurrentFiles.Clear()
+        Dim FoundCount As Int32 = 0
 
         Dim LatestFile As clsFile
 
@@ -372,12 +371,12 @@ Module modUpdate
             FilePath = My.Application.Info.DirectoryPath & "\" & LatestFile.Name
             Found = My.Computer.FileSystem.FileExists(FilePath)
             If Found Then
-                colCurrentFiles.Add(LatestFile)
+                FoundCount += 1
             End If
         Next
         SaveVersionData()
 
-        If colCurrentFiles.Count <> colLatestFiles.Count Then
+        If FoundCount <> colLatestFiles.Count Then
             PrintChat("A few files failed to download. Please try again later..", Brushes.Red)
             DeInitialize()
         End If
