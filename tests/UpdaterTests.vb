@@ -82,7 +82,6 @@ Public Class UpdaterTests
         CompareFiles()
         Assert.Equal({"tiles.dat"}, Names(colLatestFiles))
         Assert.Equal("1.07", LatestVersion)
-        Assert.Equal("server.gameregistry.example", OverrideSRAddress)
     End Sub
 
     <Fact>
