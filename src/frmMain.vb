@@ -105,6 +105,9 @@ Friend Class frmMain
         Try
             g.DrawImage(picBars.Image, 0, 0, New Rectangle(0, 0, 287, 23), GraphicsUnit.Pixel)
             Me.pCurrent.Image = bmp
+            bmp = New Drawing.Bitmap(287, 23)
+            g.Dispose()
+            g = Drawing.Graphics.FromImage(bmp)
             g.DrawImage(picBars.Image, 0, 0, New Rectangle(0, 23, 287, 23), GraphicsUnit.Pixel)
             Me.pTotal.Image = bmp
         Finally
@@ -196,7 +199,9 @@ Friend Class frmMain
                     End Using
                 End With
             End If
+            Dim old As Drawing.Image = pCurrent.Image
             pCurrent.Image = bmp
+            If old IsNot Nothing Then old.Dispose()
         Finally
             If (g IsNot Nothing) Then g.Dispose()
         End Try
@@ -221,7 +226,9 @@ Friend Class frmMain
                     End Using
                 End With
             End If
+            Dim old As Drawing.Image = Me.pTotal.Image
             Me.pTotal.Image = bmp2
+            If old IsNot Nothing Then old.Dispose()
         Finally
             If (g2 IsNot Nothing) Then g2.Dispose()
         End Try

@@ -55,7 +55,7 @@ Module modRegistry
                 MessageBox.Show("Error connecting to server registry!", "The Odyssey Online Classic", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 DeInitialize()
             End If
-        Catch ex As SocketException
+        Catch ex As Exception When TypeOf ex Is SocketException Or TypeOf ex Is IOException
             MessageBox.Show("Error connecting to server registry!", "The Odyssey Online Classic", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             DeInitialize()
         Finally
@@ -73,7 +73,7 @@ Module modRegistry
     Private Sub SendSR(ByVal st As String)
         If SRConnected And st.Length > 0 Then
             SyncLock SRStream
-                Using SWriter As StreamWriter = New StreamWriter(SRStream)
+                Using SWriter As StreamWriter = New StreamWriter(SRStream, New System.Text.UTF8Encoding(False), 1024, True)
                     SWriter.WriteLine(DoubleChar(st.Length) & st)
                     SWriter.Flush()
                 End Using
@@ -129,10 +129,10 @@ Module modRegistry
                                 sTempData = Mid(sTempData, sTempData.IndexOf(Chr(0).ToString) + 1 + 1)
                                 GServer(GameServerCount - 1).UpdateURL = s(4)
                                 ' The tile set is the single character after the fifth separator,
-                                ' stored as its code. Chr(7) becomes "7", and a missing character
-                                ' gives "0".
+                                ' stored as its code. Chr(7) becomes "7", and a missing character or
+                                ' separator gives "0".
                                 sTempData = Mid(sTempData, sTempData.IndexOf(Chr(0).ToString) + 1 + 1, 1)
-                                If sTempData.Length = 1 Then
+                                If sTempData.Length = 1 And s.Length > 5 Then
                                     GServer(GameServerCount - 1).TileSet = CStr(Asc(sTempData.Chars(0)))
                                 Else
                                     GServer(GameServerCount - 1).TileSet = "0"

@@ -225,6 +225,7 @@ Module modUpdate
             txtChat.First.Value = New ChatText(txtChat.First.Value.Text & st, txtChat.First.Value.Color)
         End If
 
+        If txtImage IsNot Nothing Then txtImage.Dispose()
         txtImage = New Bitmap(TextBoxWidth, TextBoxHeight)
         Using g As Graphics = Graphics.FromImage(txtImage)
             Dim Pos As Single
@@ -460,7 +461,8 @@ Module modUpdate
         Dim tmpFile As clsFile
 
         If Compressed = True Then
-            DownloadFile("7za.exe", "Downloading new updater...")
+            PrintChat("Downloading new updater...", Brushes.Magenta)
+            My.Computer.Network.DownloadFile("http://patch.example/upd/7za.exe", My.Application.Info.DirectoryPath & "\7za.exe")
         End If
 
         FileHandle = FreeFile()
@@ -473,7 +475,7 @@ Module modUpdate
         If Compressed = False Then
             PrintLine(FileHandle, "COPY /Y /B " & vbQuote & My.Application.Info.DirectoryPath & "\updfile.tmp " & vbQuote & " " & vbQuote & My.Application.Info.DirectoryPath & "\odyssey.exe" & vbQuote)
         Else
-            PrintLine(FileHandle, vbQuote & My.Application.Info.DirectoryPath & "\" & "7za.exe" & vbQuote & " x -bd -y " & vbQuote & My.Application.Info.DirectoryPath & "\Upd\upd.bin" & vbQuote)
+            PrintLine(FileHandle, vbQuote & My.Application.Info.DirectoryPath & "\" & "7za.exe" & vbQuote & " x -bd -y " & vbQuote & My.Application.Info.DirectoryPath & "\updfile.tmp" & vbQuote)
             PrintLine(FileHandle, "DEL " & vbQuote & My.Application.Info.DirectoryPath & "\7za.exe" & vbQuote)
         End If
 
@@ -535,7 +537,11 @@ Module modUpdate
         PrintChat("Connecting to patch server ..", Brushes.Magenta)
 
         Using TCPSck As New TcpClient
-            TCPSck.Connect(ServerIP, 80)
+            Try
+                TCPSck.Connect(ServerIP, 80)
+            Catch ex As SocketException
+                ' An unreachable server leaves TCPSck unconnected.
+            End Try
 
             If TCPSck.Connected Then
                 Dim NetStream As NetworkStream = TCPSck.GetStream()
@@ -579,7 +585,7 @@ Module modUpdate
                 WriteStream.Close()
                 NetStream.Close()
 
-                RawData.Replace(System.Environment.NewLine() & System.Environment.NewLine(), "")
+                RawData.Replace(System.Environment.NewLine() & System.Environment.NewLine(), System.Environment.NewLine())
                 Dim FileHandle As Int32
 
                 FileHandle = FreeFile()
@@ -597,6 +603,11 @@ Module modUpdate
                 End If
             End If
         End Using
+
+        ' Nothing received leaves an empty updfile.tmp, which the callers read as a failed download.
+        If My.Computer.FileSystem.FileExists(My.Application.Info.DirectoryPath & "\updfile.tmp") = False Then
+            My.Computer.FileSystem.WriteAllText(My.Application.Info.DirectoryPath & "\updfile.tmp", "", False)
+        End If
     End Sub
 
     Public Sub EndUpdate()

@@ -12,7 +12,7 @@ Public Class UpdaterTests
 
     Public Sub New()
         Directory.SetCurrentDirectory(Dir)
-        For Each name As String In {"version.dat", "updfile.tmp", "UPD.BAT", "readme.txt", "tiles.dat", "ody.args"}
+        For Each name As String In {"version.dat", "updfile.tmp", "UPD.BAT", "readme.txt", "tiles.dat", "ody.args", "7za.exe"}
             File.Delete(Path.Combine(Dir, name))
         Next
         txtImage = New Bitmap(TextBoxWidth, TextBoxHeight)
@@ -82,6 +82,9 @@ Public Class UpdaterTests
         CompareFiles()
         Assert.Equal({"tiles.dat"}, Names(colLatestFiles))
         Assert.Equal("1.07", LatestVersion)
+        ' An empty answer leaves an empty updfile.tmp, which CompareFiles reports as a failed download.
+        DownloadFile("empty.dat", "")
+        Assert.Equal("", File.ReadAllText(Path.Combine(Dir, "updfile.tmp")))
     End Sub
 
     <Fact>
@@ -92,6 +95,11 @@ Public Class UpdaterTests
         Assert.Equal(File.ReadAllBytes(Path.Combine(Served, "upd.bin")), File.ReadAllBytes(Path.Combine(Dir, "updfile.tmp")))
         Assert.Contains("COPY /Y /B", File.ReadAllText(Path.Combine(Dir, "UPD.BAT")))
         Assert.Equal({"1.07", "readme.txt,3"}, ReadVersionData())
+        ' A compressed updater stays where it was fetched, and the extractor comes beside it.
+        Assert.ThrowsAny(Of Exception)(Sub() UpdateMe(True))
+        Assert.Equal(File.ReadAllBytes(Path.Combine(Served, "upd.bin")), File.ReadAllBytes(Path.Combine(Dir, "updfile.tmp")))
+        Assert.Equal(File.ReadAllBytes(Path.Combine(Served, "7za.exe")), File.ReadAllBytes(Path.Combine(Dir, "7za.exe")))
+        Assert.Contains("x -bd -y """ & Dir & "\updfile.tmp""", File.ReadAllText(Path.Combine(Dir, "UPD.BAT")))
     End Sub
 
     <Fact>
@@ -160,6 +168,10 @@ Public Class UpdaterTests
         Assert.Equal(2, GameServerCount)
         Assert.Equal({"7", "host", "Name", "Text", "url", "0"}, {GServer(1).ID, GServer(1).Address, GServer(1).Name, GServer(1).Description, GServer(1).UpdateURL, GServer(1).TileSet})
         Assert.Equal("", SRData)
+        ' Without the fifth separator there is no tile set either.
+        body = body.TrimEnd(Chr(0))
+        ReadSRData(DoubleChar(body.Length) & body)
+        Assert.Equal("0", GServer(2).TileSet)
     End Sub
 
     <Fact>

@@ -1,5 +1,6 @@
 ' Stand-in for the game-server registry: listens on 127.0.0.1:5679 and, for each connection,
-' reads the updater's request line, answers with one type-4 packet a line of servers.txt
+' reads the updater's request line, sends a type-255 ping line and reads the updater's echo of
+' it, then answers with one type-4 packet a line of servers.txt
 ' (id,address,name,description,update address,tile set) and closes the connection.
 Imports System.IO
 Imports System.Net
@@ -14,6 +15,10 @@ Module Registry
             Using client As TcpClient = listener.AcceptTcpClient(),
                   reader As New StreamReader(client.GetStream()),
                   writer As New StreamWriter(client.GetStream(), New UTF8Encoding(False))
+                ' stubs/start only checks that the port is open: it sends nothing.
+                If reader.ReadLine() Is Nothing Then Continue Do
+                writer.WriteLine(ChrW(0) & ChrW(2) & ChrW(255) & "p")
+                writer.Flush()
                 reader.ReadLine()
                 For Each line As String In File.ReadAllLines(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "servers.txt"))
                     Dim fields() As String = line.Split(","c)
