@@ -92,7 +92,7 @@ Friend Class frmMain
 	Private Sub frmMain_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
 		'On Error Resume Next
 		Dim g As Graphics = e.Graphics
-		g.DrawImage(txtImage, 8, 35, txtImage.Width, txtImage.Height)
+		g.DrawImage(txtImage, TextBoxLeft, TextBoxTop, txtImage.Width, txtImage.Height)
         'On Error GoTo 0
 	End Sub
 
@@ -100,15 +100,15 @@ Friend Class frmMain
         Call ChangeTotalPercent(0.0F, "")
         Call ChangePercent(0.0F, "")
 
-        Dim bmp As Drawing.Bitmap = New Drawing.Bitmap(287, 23)
+        Dim bmp As Drawing.Bitmap = New Drawing.Bitmap(ProgressBar1Width, ProgressBar1Height)
         Dim g As Drawing.Graphics = Drawing.Graphics.FromImage(bmp)
         Try
-            g.DrawImage(picBars.Image, 0, 0, New Rectangle(0, 0, 287, 23), GraphicsUnit.Pixel)
+            g.DrawImage(picBars.Image, 0, 0, New Rectangle(0, 0, ProgressBar1Width, ProgressBar1Height), GraphicsUnit.Pixel)
             Me.pCurrent.Image = bmp
-            bmp = New Drawing.Bitmap(287, 23)
+            bmp = New Drawing.Bitmap(ProgressBar2Width, ProgressBar2Height)
             g.Dispose()
             g = Drawing.Graphics.FromImage(bmp)
-            g.DrawImage(picBars.Image, 0, 0, New Rectangle(0, 23, 287, 23), GraphicsUnit.Pixel)
+            g.DrawImage(picBars.Image, 0, 0, New Rectangle(0, 23, ProgressBar2Width, ProgressBar2Height), GraphicsUnit.Pixel)
             Me.pTotal.Image = bmp
         Finally
             If (g IsNot Nothing) Then g.Dispose()
@@ -173,29 +173,29 @@ Friend Class frmMain
 
         'On Error Resume Next
 
-        Dim bmp As Drawing.Bitmap = New Drawing.Bitmap(287, 23)
+        Dim bmp As Drawing.Bitmap = New Drawing.Bitmap(ProgressBar1Width, ProgressBar1Height)
         Dim g As Drawing.Graphics = Drawing.Graphics.FromImage(bmp)
         Try
             ' The picBars strip holds four 23-pixel rows: empty current bar at y 0, empty total at
             ' 23, filled current at 46 and filled total at 69.
-            g.DrawImage(picBars.Image, 0, 0, New Rectangle(0, 0, 287, 23), GraphicsUnit.Pixel)
+            g.DrawImage(picBars.Image, 0, 0, New Rectangle(0, 0, ProgressBar1Width, ProgressBar1Height), GraphicsUnit.Pixel)
             Dim width As Single
             If fileProgress > 0.0 Then
                 ' Scales the percentage to the 287-pixel bar; for example 50 gives 143.5, which
                 ' CInt rounds to 144 pixels of fill.
-                width = ((fileProgress / 100) * 287)
+                width = ((fileProgress / 100) * ProgressBar1Width)
                 If width > 0.0 Then
                     ' A value above 100 percent skips the fill entirely instead of drawing past
                     ' the bar.
-                    If width <= 287 Then
-                        g.DrawImage(picBars.Image, 0, 0, New Rectangle(0, 46, CInt(width), 23), GraphicsUnit.Pixel)
+                    If width <= ProgressBar1Width Then
+                        g.DrawImage(picBars.Image, 0, 0, New Rectangle(0, 46, CInt(width), ProgressBar1Height), GraphicsUnit.Pixel)
                     End If
                 End If
                 With Me
                     Using sf As New Drawing.StringFormat
                         sf.Alignment = Drawing.StringAlignment.Center
                         sf.LineAlignment = Drawing.StringAlignment.Center
-                        g.DrawString(fileString, .Font, Brushes.White, New Rectangle(0, 0, 287, 23), sf)
+                        g.DrawString(fileString, .Font, Brushes.White, New Rectangle(0, 0, ProgressBar1Width, ProgressBar1Height), sf)
                     End Using
                 End With
             End If
@@ -206,23 +206,23 @@ Friend Class frmMain
             If (g IsNot Nothing) Then g.Dispose()
         End Try
 
-        Dim bmp2 As Drawing.Bitmap = New Drawing.Bitmap(287, 23)
+        Dim bmp2 As Drawing.Bitmap = New Drawing.Bitmap(ProgressBar2Width, ProgressBar2Height)
         Dim g2 As Drawing.Graphics = Drawing.Graphics.FromImage(bmp2)
         Try
-            g2.DrawImage(picBars.Image, 0, 0, New Rectangle(0, 23, 287, 23), GraphicsUnit.Pixel)
+            g2.DrawImage(picBars.Image, 0, 0, New Rectangle(0, 23, ProgressBar2Width, ProgressBar2Height), GraphicsUnit.Pixel)
             Dim width As Single
             If totalProgress > 0.0 Then
-                width = ((totalProgress / 100) * 287)
+                width = ((totalProgress / 100) * ProgressBar2Width)
                 If width > 0.0 Then
-                    If width <= 287 Then
-                        g2.DrawImage(picBars.Image, 0, 0, New Rectangle(0, 69, CInt(width), 23), GraphicsUnit.Pixel)
+                    If width <= ProgressBar2Width Then
+                        g2.DrawImage(picBars.Image, 0, 0, New Rectangle(0, 69, CInt(width), ProgressBar2Height), GraphicsUnit.Pixel)
                     End If
                 End If
                 With Me
                     Using sf As New Drawing.StringFormat
                         sf.Alignment = Drawing.StringAlignment.Center
                         sf.LineAlignment = Drawing.StringAlignment.Center
-                        g2.DrawString(totalString, .Font, Brushes.White, New Rectangle(0, 0, 287, 23), sf)
+                        g2.DrawString(totalString, .Font, Brushes.White, New Rectangle(0, 0, ProgressBar2Width, ProgressBar2Height), sf)
                     End Using
                 End With
             End If
