@@ -235,7 +235,7 @@ Module modUpdate
 
             Size = g.MeasureString("A", fMain.Font)
             c = Size.Height
-            Pos = CType(TextBoxHeight - c, Single)
+            Pos = TextBoxHeight - c
 
             For Each ChatLine In txtChat
                 If Pos > 0 Then
@@ -404,8 +404,8 @@ Module modUpdate
         Dim Hours As Int32
         Dim Minutes As Int32
 
-        Hours = CType(Math.Floor(CDbl((Seconds / 3600))), Integer)
-        Minutes = CType(Math.Floor(CDbl((Seconds - Hours * 3600) / 60)), Integer)
+        Hours = CType(Math.Floor(Seconds / 3600), Integer)
+        Minutes = CType(Math.Floor((Seconds - Hours * 3600) / 60), Integer)
         Seconds = CInt(Math.Floor(CDec(Seconds - Hours * 3600 - Minutes * 60)))
 
         If Hours > 0 Then
@@ -586,9 +586,6 @@ Module modUpdate
                 NetStream.Close()
 
                 RawData.Replace(System.Environment.NewLine() & System.Environment.NewLine(), System.Environment.NewLine())
-                Dim FileHandle As Int32
-
-                FileHandle = FreeFile()
 
                 If RawData.Length > 0 Then
                     Using Writer As StreamWriter = My.Computer.FileSystem.OpenTextFileWriter(My.Application.Info.DirectoryPath & "\updfile.tmp", True)
@@ -670,7 +667,7 @@ Module modUpdate
             EndUpdate()
         End If
 
-        ChangeTotalPercent(CType(0, Single), "")
+        ChangeTotalPercent(0.0F, "")
         CurrentVersion = LatestVersion
         SaveVersionData()
     End Sub
