@@ -133,9 +133,9 @@ Friend Class frmMain
         File = colLatestFiles(dl.CurrentFile.Name)
         ' Updates the version of an already recorded file, or appends the file if it is new, so
         ' each name is recorded once.
-        For Each thing As clsFile In colCurrentFiles
-            If thing.Name = File.Name Then
-                thing.Version = File.Version
+        For Each CurrentFile As clsFile In colCurrentFiles
+            If CurrentFile.Name = File.Name Then
+                CurrentFile.Version = File.Version
                 exists = True
                 Exit For
             End If

@@ -129,9 +129,9 @@ Module modUpdate
         Public Property Text As String
         Public Property Color As System.Drawing.Brush
 
-        Sub New(ByVal __text As String, ByVal __color As System.Drawing.Brush)
-            Text = __text
-            Color = __color
+        Sub New(ByVal lineText As String, ByVal lineColor As System.Drawing.Brush)
+            Text = lineText
+            Color = lineColor
         End Sub
     End Structure
 
